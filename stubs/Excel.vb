@@ -1,4 +1,4 @@
-' Stand-in for Microsoft Excel, a host program that is not rebuilt here. CreateObject("Excel.Application")
+' Stand-in for Excel, the spreadsheet program: a host program that is not rebuilt here. CreateObject("Excel.Application")
 ' makes this class through its ProgId. It has only what the program calls: a workbook opens an
 ' existing file, and refreshing, saving and closing it leave the file as it is.
 Namespace Excel

@@ -16,4 +16,11 @@ Public Class LogTests
             Assert.DoesNotContain(cRefusal, lLog)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub RemoteClearTraceEmptiesTheLog()
+        BExTrace.WriteLine("a line")
+        Call New RemoteTraceIPC().clearTrace()
+        Assert.Equal("", BExTrace.TraceString)
+    End Sub
 End Class
