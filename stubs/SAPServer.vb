@@ -91,14 +91,16 @@ Namespace SAP.Connector
                 Dim lSettings As New XmlWriterSettings
                 lSettings.OmitXmlDeclaration = True
                 lSettings.Encoding = New Text.UTF8Encoding(False)
-                lResponse.ContentType = "text/xml"
-                Using lWriter As XmlWriter = XmlWriter.Create(lResponse.OutputStream, lSettings)
+                Dim lAnswer As New MemoryStream
+                Using lWriter As XmlWriter = XmlWriter.Create(lAnswer, lSettings)
                     lWriter.WriteStartElement(lMethod.Name)
                     For i As Integer = 0 To lParameters.Length - 1
                         If lParameters(i).ParameterType.IsByRef Then Serializer(lParameters(i)).Serialize(lWriter, lValues(i), lNamespaces)
                     Next
                     lWriter.WriteEndElement()
                 End Using
+                lResponse.ContentType = "text/xml"
+                lResponse.OutputStream.Write(lAnswer.ToArray(), 0, CInt(lAnswer.Length))
             Catch ex As Exception
                 lResponse.StatusCode = 500
                 Dim lBytes As Byte() = Text.Encoding.UTF8.GetBytes(ex.Message)
