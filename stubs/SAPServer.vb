@@ -67,16 +67,18 @@ Namespace SAP.Connector
                                                                    BindingFlags.Instance Or BindingFlags.NonPublic)
                 If lMethod Is Nothing OrElse Not lMethod.GetBaseDefinition().IsAbstract Then
                     lResponse.StatusCode = 404
-                    lResponse.Close()
-                    Return
+                    Exit Try
                 End If
                 Dim lParameters As ParameterInfo() = lMethod.GetParameters()
                 Dim lValues(lParameters.Length - 1) As Object
+                Dim lSerializers(lParameters.Length - 1) As XmlSerializer
                 For i As Integer = 0 To lParameters.Length - 1
-                    Dim lType As Type = DataType(lParameters(i))
+                    Dim lType As Type = lParameters(i).ParameterType
+                    If lType.IsByRef Then lType = lType.GetElementType()
+                    lSerializers(i) = New XmlSerializer(lType, New XmlRootAttribute(lParameters(i).Name))
                     Dim lNode As XmlElement = lRequest.DocumentElement(lParameters(i).Name)
                     If lNode IsNot Nothing Then
-                        lValues(i) = Serializer(lParameters(i)).Deserialize(New XmlNodeReader(lNode))
+                        lValues(i) = lSerializers(i).Deserialize(New XmlNodeReader(lNode))
                     ElseIf GetType(SAPTable).IsAssignableFrom(lType) Then
                         lValues(i) = Activator.CreateInstance(lType)
                     End If
@@ -95,7 +97,7 @@ Namespace SAP.Connector
                 Using lWriter As XmlWriter = XmlWriter.Create(lAnswer, lSettings)
                     lWriter.WriteStartElement(lMethod.Name)
                     For i As Integer = 0 To lParameters.Length - 1
-                        If lParameters(i).ParameterType.IsByRef Then Serializer(lParameters(i)).Serialize(lWriter, lValues(i), lNamespaces)
+                        If lParameters(i).ParameterType.IsByRef Then lSerializers(i).Serialize(lWriter, lValues(i), lNamespaces)
                     Next
                     lWriter.WriteEndElement()
                 End Using
@@ -108,14 +110,5 @@ Namespace SAP.Connector
             End Try
             lResponse.Close()
         End Sub
-
-        Private Shared Function DataType(ByVal iParameter As ParameterInfo) As Type
-            If iParameter.ParameterType.IsByRef Then Return iParameter.ParameterType.GetElementType()
-            Return iParameter.ParameterType
-        End Function
-
-        Private Shared Function Serializer(ByVal iParameter As ParameterInfo) As XmlSerializer
-            Return New XmlSerializer(DataType(iParameter), New XmlRootAttribute(iParameter.Name))
-        End Function
     End Class
 End Namespace
