@@ -24,6 +24,7 @@ Public Class ConnectorTests
                 Assert.Equal({"first", "second"}, File.ReadAllLines(lFile))
                 lServer.CallFunction(lCall)
                 Assert.Equal({"first", "second", "first", "second"}, File.ReadAllLines(lFile))
+                Assert.NotEqual("0", lServer.CallFunction(lCall.Replace(lFile, Path.Combine(lFile, "missing")))("E_SUBRC").InnerText)
             End Using
         Finally
             File.Delete(lFile)

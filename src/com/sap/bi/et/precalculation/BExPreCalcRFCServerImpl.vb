@@ -190,13 +190,16 @@ Public Class BExPreCalcRFCServerImpl
                 streamWriter = New StreamWriter(I_FILENAME, False)
             End Try
 
-            For Each Line As RSBO_S_CHARLINE In I_T_DATA
-                streamWriter.WriteLine(Line.LINE.ToString())
-            Next
-
-            streamWriter.Close()
+            Try
+                For Each Line As RSBO_S_CHARLINE In I_T_DATA
+                    streamWriter.WriteLine(Line.LINE.ToString())
+                Next
+            Finally
+                streamWriter.Close()
+            End Try
         Catch ex As Exception
             BExTrace.WriteLine(ex)
+            E_SUBRC = 1
         End Try
     End Sub
 
