@@ -45,6 +45,7 @@ Public Class ExcelTests
             Next
             Dim lSizeNew As Integer = CInt(lAnswer.SelectSingleNode("I_T_WORKBOOKPROPERTIES/RRX_S_W3QUERY[NAME='FILE_SIZE_NEW']/VALUE").InnerText)
             Assert.Equal(lWorkbook, lAnswered.Take(lSizeNew).ToArray())
+            Assert.Equal(lSizeNew, lAnswer.SelectNodes("C_T_BIN_FILE/RSRWBSTORE/CLUSTR").Cast(Of XmlNode)().Sum(Function(lRow) CInt(lRow.InnerText)))
             Dim lMessages As XmlNodeList = lAnswer.SelectNodes("E_T_MESSAGE/BICS_PROV_MESSAGE")
             Assert.All(lMessages.Cast(Of XmlNode)(), Sub(lMessage) Assert.Equal("S", lMessage("MSGTY").InnerText))
             Assert.Contains("'V1', YEAR = '2026'", Text(lMessages))

@@ -82,24 +82,26 @@ Public Class BExPreCalcRFCServerImpl
         Dim lFilepos As Integer = iFileSize
         Dim lLength As Integer = 0
 
-        For Each lLine As RSRWBSTORE In I_T_BIN
-            If iFileSize <> 0 Then
-                If lFilepos < lLine.CLUSTD.Length Then
-                    For i = 0 To lFilepos - 1
-                        lWriter.Write(CType(lLine.CLUSTD.GetValue(i), Byte))
-                    Next
+        Try
+            For Each lLine As RSRWBSTORE In I_T_BIN
+                If iFileSize <> 0 Then
+                    If lFilepos < lLine.CLUSTD.Length Then
+                        For i = 0 To lFilepos - 1
+                            lWriter.Write(CType(lLine.CLUSTD.GetValue(i), Byte))
+                        Next
+                    Else
+                        lWriter.Write(lLine.CLUSTD)
+                        lLength = lLength + lLine.CLUSTD.Length
+                    End If
+                    lFilepos = lFilepos - lLine.CLUSTD.Length
                 Else
                     lWriter.Write(lLine.CLUSTD)
-                    lLength = lLength + lLine.CLUSTD.Length
                 End If
-                lFilepos = lFilepos - lLine.CLUSTD.Length
-            Else
-                lWriter.Write(lLine.CLUSTD)
-            End If
-        Next
-
-        lWriter.Close()
-        lStream.Close()
+            Next
+        Finally
+            lWriter.Close()
+            lStream.Close()
+        End Try
 
         BExFileUtilities.AddFile(iFilename)
 
@@ -134,7 +136,7 @@ Public Class BExPreCalcRFCServerImpl
                 Buffer.BlockCopy(iBytes, i * cSizeClustd, line.CLUSTD, 0, cSizeClustd)
             Else
                 Buffer.BlockCopy(iBytes, i * cSizeClustd, line.CLUSTD, 0, iBytes.Length - i * cSizeClustd)
-                line.CLUSTR = CShort(iBytes.Length - i * cSizeClustd - 1)
+                line.CLUSTR = CShort(iBytes.Length - i * cSizeClustd)
             End If
 
             E_T_BIN.Add(line)
