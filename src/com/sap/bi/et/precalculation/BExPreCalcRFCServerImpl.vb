@@ -626,6 +626,8 @@ Public Class BExPreCalcRFCServerImpl
         Dim result As String = ""
         Do
             result = Console.ReadLine()
+            ' No command can come once the input has ended: serve on without reading.
+            If result Is Nothing Then Thread.Sleep(Timeout.Infinite)
             Select Case result
                 Case "Stop"
                     Host.Stop()
