@@ -26,7 +26,7 @@ Public Class BExPreCalcRFCServerImpl
     Private Shared psDll3InUse As Boolean = False
 
     Private Shared ReadOnly psMapSessionId As New Hashtable
-    Private pInstances As Integer = 0
+    Private Shared pInstances As Integer = 0
     Delegate Sub HostStop(ByVal iInstance As BExPreCalcRFCServerImpl)
     Event StopHost As HostStop
     Delegate Sub TraceStep(ByVal iImpl As BExPreCalcRFCServerImpl, ByVal iMessageNr As Integer, ByVal iClassName As String, ByVal Message As String, ByVal iParams() As String)
@@ -78,12 +78,13 @@ Public Class BExPreCalcRFCServerImpl
             loStreamWriter = New StreamWriter(I_FILENAME, False)
         End Try
 
-        For Each loItem In I_T_DATA
-            loStreamWriter.WriteLine(loItem.LINE.ToString())
-        Next loItem
-
-
-        loStreamWriter.Close()
+        Try
+            For Each loItem In I_T_DATA
+                loStreamWriter.WriteLine(loItem.LINE.ToString())
+            Next loItem
+        Finally
+            loStreamWriter.Close()
+        End Try
         Console.WriteLine("RSBO_OPEN_HUB: finish writing File " & I_FILENAME.ToString())
     End Sub
 
@@ -169,6 +170,8 @@ Public Class BExPreCalcRFCServerImpl
         ' ==============================================
         Dim fs As FileStream
         Dim w As BinaryWriter
+        Dim lError As Exception
+        Dim lReleased As Boolean
 
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         ' implicit call from BW server
@@ -213,12 +216,14 @@ Public Class BExPreCalcRFCServerImpl
                     w = New BinaryWriter(fs)
 
                     Dim loCRWBSTORE2 As New RSRWBSTORE
-                    For Each loCRWBSTORE2 In C_T_BIN_FILE
-                        w.Write(loCRWBSTORE2.CLUSTD)
-                    Next
-
-                    w.Close()
-                    fs.Close()
+                    Try
+                        For Each loCRWBSTORE2 In C_T_BIN_FILE
+                            w.Write(loCRWBSTORE2.CLUSTD)
+                        Next
+                    Finally
+                        w.Close()
+                        fs.Close()
+                    End Try
 
                     Trace.WriteLine("BExPreCalcRFCServerImpl:RS_PREC_PRECALCULATE - Request transfered to Prec-DLL")
                     Trace.Flush()
@@ -258,7 +263,7 @@ Public Class BExPreCalcRFCServerImpl
                     Trace.Flush()
                     'we have to take everything from the file here now:
                     C_T_BIN_FILE.Clear()
-                    loCRWBSTORE.CLUSTD = New Byte(2886) {}  '2st BIG = 2885 USED
+                    loCRWBSTORE.CLUSTD = New Byte(2885) {}  '2886 bytes, all used
 
                     '#######################################################################################################
 
@@ -266,7 +271,7 @@ Public Class BExPreCalcRFCServerImpl
                         loCRWBSTORE.CLUSTD.SetValue(ktemp, lIndex)
                         lIndex = lIndex + 1
 
-                        If lIndex = 2885 Then
+                        If lIndex = 2886 Then
                             lIndex = 0
 
                             loCRWBSTORE.LINENUMBER = lLineNumber
@@ -275,12 +280,12 @@ Public Class BExPreCalcRFCServerImpl
 
                             C_T_BIN_FILE.Add(loCRWBSTORE)
                             loCRWBSTORE = New RSRWBSTORE
-                            loCRWBSTORE.CLUSTD = New Byte(2886) {}
+                            loCRWBSTORE.CLUSTD = New Byte(2885) {}
                             lLineNumber = lLineNumber + 1
                         End If
                     Next
 
-                    ' Last line is not filled with 2885 byes -> need to add one more row.
+                    ' Last line is not filled with 2886 byes -> need to add one more row.
                     If lIndex > 0 Then
                         loCRWBSTORE.LINENUMBER = lLineNumber
                         loCRWBSTORE.OBJVERS = "A"
@@ -293,33 +298,42 @@ Public Class BExPreCalcRFCServerImpl
             Catch excep As Exception
                 Trace.WriteLine("***** BExPreCalcRFCServerImpl:RS_PREC_PRECALCULATE - Error - " & excep.Message)
                 Trace.Flush()
+                lError = excep
             End Try
         Finally
-            ' Each thread instance will be assigned to a specific MS Excel instance
-            Select Case lInstanceID
-                Case 1
-                    psDll1.KillProc()
-                    psDll1.DeleteFile()
-                Case 2
-                    psDll2.KillProc()
-                    psDll2.DeleteFile()
-                Case 3
-                    psDll3.KillProc()
-                    psDll3.DeleteFile()
-            End Select
-            DecreaseInstances()
+            ' An abort request for this session may have released its instance already.
+            lReleased = Not psMapSessionId.ContainsKey(I_SESSIONID)
+            If Not lReleased Then
+                ' Each thread instance will be assigned to a specific MS Excel instance
+                Select Case lInstanceID
+                    Case 1
+                        psDll1.KillProc()
+                        psDll1.DeleteFile()
+                    Case 2
+                        psDll2.KillProc()
+                        psDll2.DeleteFile()
+                    Case 3
+                        psDll3.KillProc()
+                        psDll3.DeleteFile()
+                End Select
+                DecreaseInstances()
+            End If
         End Try
 
-        psMapSessionId.Remove(I_SESSIONID)
-        ' each thread instance will be assigned to a specific MS Excel instance
-        Select Case lInstanceID
-            Case 1
-                psDll1InUse = False
-            Case 2
-                psDll2InUse = False
-            Case 3
-                psDll3InUse = False
-        End Select
+        If Not lReleased Then
+            psMapSessionId.Remove(I_SESSIONID)
+            ' each thread instance will be assigned to a specific MS Excel instance
+            Select Case lInstanceID
+                Case 1
+                    psDll1InUse = False
+                Case 2
+                    psDll2InUse = False
+                Case 3
+                    psDll3InUse = False
+            End Select
+        End If
+        ' The caller learns of a failed precalculation.
+        If lError IsNot Nothing Then Throw lError
 
         Trace.WriteLine("BExPreCalcRFCServerImpl:RS_PREC_PRECALCULATE - reading file contents locally " + lFileName)
         Trace.Flush()
