@@ -16,8 +16,8 @@ Public Class BExPreCalcRFCServerImpl
     Private Const cTrue As String = "X"
     Private Const cFalse As String = ""
     Private Const cEnvVariableInfoProviderFolder As String = "BW_FILEPROV_FOLDER"
-    Private Shared psCouunt As Integer
-    Private pCount As Integer
+    Private Shared psServerCount As Integer
+    Private pServerNumber As Integer
     Private pLockedInstance As Boolean
     Private pInUse As Boolean
     Private pVisibleState As Boolean = False
@@ -30,7 +30,7 @@ Public Class BExPreCalcRFCServerImpl
 
     Public Event stopHost()
 
-    Private Shared pscount As Integer
+    Private Shared psThreadCount As Integer
     Private Shared psInstances As New BExInstances
     Private Shared LockMe As String = "LockME"
     Private Shared psThreadCountString As String = "LockThreadCountString"
@@ -42,8 +42,8 @@ Public Class BExPreCalcRFCServerImpl
         Get
             If Thread.CurrentThread.Name = "" Then
                 SyncLock psThreadCountString
-                    Thread.CurrentThread.Name = pscount.ToString()
-                    pscount = pscount + 1
+                    Thread.CurrentThread.Name = psThreadCount.ToString()
+                    psThreadCount = psThreadCount + 1
                 End SyncLock
             End If
             Return Thread.CurrentThread.Name
@@ -53,8 +53,8 @@ Public Class BExPreCalcRFCServerImpl
     Public Sub New(ByVal Args As String(), ByVal Host As SAPServerHost)
         MyBase.New(Args, Host)
         SyncLock LockMe
-            pCount = psCouunt
-            psCouunt = psCouunt + 1
+            pServerNumber = psServerCount
+            psServerCount = psServerCount + 1
         End SyncLock
     End Sub
 
