@@ -415,7 +415,7 @@ Public Class BExPreCalcRFCServerImpl
         End Try
         ' Release by End Sub...
         Try
-            LeaveRS_PREC_PRECALULATE(I_SESSIONID, _
+            LeaveRS_PREC_PRECALCULATE(I_SESSIONID, _
                                      E_T_MESSAGE)
         Catch ex2 As Exception
             ' Ignore any exception in above call 
@@ -455,7 +455,7 @@ Public Class BExPreCalcRFCServerImpl
     End Sub
 
 
-    Private Sub LeaveRS_PREC_PRECALULATE(ByVal i_SESSIONID As String, _
+    Private Sub LeaveRS_PREC_PRECALCULATE(ByVal i_SESSIONID As String, _
                                          ByVal E_T_MESSAGE As BICS_PROV_T_MESSAGE)
         Try
             BExTrace.WriteLine("LeaveRS_PREC_PRECALULATE1")
