@@ -87,7 +87,7 @@ Public Class BExPreCalcRFCServerImpl
                 If iFileSize <> 0 Then
                     If lFilepos < lLine.CLUSTD.Length Then
                         For i = 0 To lFilepos - 1
-                            lWriter.Write(CType(lLine.CLUSTD.GetValue(i), Byte))
+                            lWriter.Write(lLine.CLUSTD(i))
                         Next
                     Else
                         lWriter.Write(lLine.CLUSTD)
@@ -126,10 +126,7 @@ Public Class BExPreCalcRFCServerImpl
             line.LINENUMBER = i + 1
             line.CLUSTR = cSizeClustd
 
-            Dim lSizeClustd(cSizeClustd - 1) As Byte
-
-
-            line.CLUSTD = lSizeClustd
+            line.CLUSTD = New Byte(cSizeClustd - 1) {}
             line.OBJVERS = cObjversActive
 
             If iBytes.Length - (i + 1) * cSizeClustd > 0 Then
@@ -270,7 +267,6 @@ Public Class BExPreCalcRFCServerImpl
         ' Set in use...
         If lSuccess = True Then
             pInUse = True
-            Dim lRet As New BICS_PROV_MESSAGE
 
             StringToMessage("Connection passed", _
                             E_T_MESSAGE, _
