@@ -548,24 +548,24 @@ Public Class BExPreCalcRFCServerImpl
 
         Dim i As Integer
         Dim lMessage As BICS_PROV_MESSAGE
-        For Each lTemp As String In iString.Split(ControlChars.Cr)
-            Dim lTemp2 As String = lTemp.Replace(vbLf, "")
+        For Each lLine As String In iString.Split(ControlChars.Cr)
+            Dim lText As String = lLine.Replace(vbLf, "")
             i = 0
 
-            While i < lTemp2.Length
+            While i < lText.Length
                 lMessage = New BICS_PROV_MESSAGE
                 lMessage.MSGTY = iType
                 lMessage.MSGID = iId
                 lMessage.MSGNO = iNo
-                If i + 100 < lTemp2.Length Then
-                    lMessage.MSGV1 = lTemp2.Substring(i, 50)
-                    lMessage.MSGV2 = lTemp2.Substring(i + 50, 50)
+                If i + 100 < lText.Length Then
+                    lMessage.MSGV1 = lText.Substring(i, 50)
+                    lMessage.MSGV2 = lText.Substring(i + 50, 50)
                     i = i + 50
                 Else
-                    If i + 50 < lTemp2.Length Then
-                        lMessage.MSGV1 = lTemp2.Substring(i, 50)
+                    If i + 50 < lText.Length Then
+                        lMessage.MSGV1 = lText.Substring(i, 50)
                     Else
-                        lMessage.MSGV1 = lTemp2.Substring(i)
+                        lMessage.MSGV1 = lText.Substring(i)
                     End If
                 End If
                 i = i + 50
@@ -604,7 +604,7 @@ Public Class BExPreCalcRFCServerImpl
         Do
             Console.WriteLine("Create RFC Server BExPreCalcRFCServerImpl instance {0}", ind)
             'avoid value "nothing" is not thrown after host.stop (.net bug)
-            Dim re As New BExPreCalcRFCServerImpl(Args, Host)
+            Dim Server As New BExPreCalcRFCServerImpl(Args, Host)
             ind = ind + 1
 
         Loop While (ind <= 3)
