@@ -48,17 +48,16 @@ Public Class BExPreCalcRFCServerImpl
         ' implicit call from BW server
         ' C_ACT_FREE : (0) - no instance is busy
         ' C_ACT_BUSY : (1) - at least one instance is busy 
-        Dim E_S_STATE_Temp As New RSR_S_PREC_STATE
+        E_S_STATE = New RSR_S_PREC_STATE
         Try
             Trace.WriteLine("BExPreCalcRFCServerImpl:RS_PREC_GET_SERVER_STATUS - Inside get server state")
 
         Catch excep As Exception
             Trace.WriteLine("BExPreCalcRFCServerImpl:RS_PREC_GET_SERVER_STATUS - Inside get server state - got an error")
         End Try
-        If pInstances >= cMaxServers Then E_S_STATE_Temp.CURRENT_ACTIVITY = "01" Else E_S_STATE_Temp.CURRENT_ACTIVITY = "00"
-        E_S_STATE_Temp.CURRENT_INSTANCES = pInstances
+        If pInstances >= cMaxServers Then E_S_STATE.CURRENT_ACTIVITY = "01" Else E_S_STATE.CURRENT_ACTIVITY = "00"
+        E_S_STATE.CURRENT_INSTANCES = pInstances
         Console.WriteLine("Server requested Status")
-        E_S_STATE = E_S_STATE_Temp
 
         Trace.WriteLine("BExPreCalcRFCServerImpl:RS_PREC_GET_SERVER_STATUS - The state returned is " + E_S_STATE.CURRENT_ACTIVITY)
         Trace.WriteLine("BExPreCalcRFCServerImpl:RS_PREC_GET_SERVER_STATUS - The instances returned is " & E_S_STATE.CURRENT_INSTANCES)
@@ -163,8 +162,8 @@ Public Class BExPreCalcRFCServerImpl
 
         Dim lInstanceID As Integer = 0
         Dim loCRWBSTORE As New RSRWBSTORE
-        Dim ktemp As Byte
-        Dim C_SAMFILE() As Byte
+        Dim lByte As Byte
+        Dim lBytes() As Byte
 
         ' Source File
         ' ==============================================
@@ -215,7 +214,7 @@ Public Class BExPreCalcRFCServerImpl
                     fs = New FileStream(lFileName, FileMode.CreateNew)
                     w = New BinaryWriter(fs)
 
-                    Dim loCRWBSTORE2 As New RSRWBSTORE
+                    Dim loCRWBSTORE2 As RSRWBSTORE
                     Try
                         For Each loCRWBSTORE2 In C_T_BIN_FILE
                             w.Write(loCRWBSTORE2.CLUSTD)
@@ -249,13 +248,13 @@ Public Class BExPreCalcRFCServerImpl
                     '
                     ' support multiple instances of MS Excel 
                     If lInstanceID = 1 Then
-                        C_SAMFILE = psDll1.GetBytes
+                        lBytes = psDll1.GetBytes
                     ElseIf lInstanceID = 2 Then
-                        C_SAMFILE = psDll2.GetBytes
+                        lBytes = psDll2.GetBytes
                     ElseIf lInstanceID = 3 Then
-                        C_SAMFILE = psDll3.GetBytes
+                        lBytes = psDll3.GetBytes
                     Else    'usually 0 here - we don't know the instance - use a default
-                        C_SAMFILE = psDll1.GetBytes
+                        lBytes = psDll1.GetBytes
                     End If
 
 
@@ -267,8 +266,8 @@ Public Class BExPreCalcRFCServerImpl
 
                     '#######################################################################################################
 
-                    For Each ktemp In C_SAMFILE
-                        loCRWBSTORE.CLUSTD.SetValue(ktemp, lIndex)
+                    For Each lByte In lBytes
+                        loCRWBSTORE.CLUSTD(lIndex) = lByte
                         lIndex = lIndex + 1
 
                         If lIndex = 2886 Then
@@ -337,10 +336,10 @@ Public Class BExPreCalcRFCServerImpl
 
         Trace.WriteLine("BExPreCalcRFCServerImpl:RS_PREC_PRECALCULATE - reading file contents locally " + lFileName)
         Trace.Flush()
-        If lFileName IsNot Nothing AndAlso C_SAMFILE IsNot Nothing Then
+        If lFileName IsNot Nothing AndAlso lBytes IsNot Nothing Then
             fs = New FileStream(lFileName, FileMode.CreateNew)
             w = New BinaryWriter(fs)
-            w.Write(C_SAMFILE)
+            w.Write(lBytes)
             w.Close()
             fs.Close()
         End If
@@ -355,7 +354,6 @@ Public Class BExPreCalcRFCServerImpl
         lLogFile = File.Open(lStr, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         lReadStream = New StreamReader(lLogFile)
 
-        E_LOG = "Dummy"
         E_LOG = lReadStream.ReadToEnd
         lReadStream.Close
         lLogFile.Close
